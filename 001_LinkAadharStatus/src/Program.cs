@@ -1,0 +1,20 @@
+using System;
+using System.Windows.Forms;
+
+namespace LinkAadharStatus
+{
+    static class Program
+    {
+        /// <summary>
+        /// The main entry point for the application.
+        /// </summary>
+        [STAThread]
+        static void Main()
+        {
+            Application.EnableVisualStyles();
+            Application.SetCompatibleTextRenderingDefault(false);
+            // Runs the message loop on this thread until the startup form is closed.
+            Application.Run(new frmTRACES());
+        }
+    }
+}
