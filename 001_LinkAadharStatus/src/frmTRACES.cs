@@ -397,9 +397,11 @@ namespace LinkAadharStatus
 
         private void frmTRACES_Load(object sender, EventArgs e)
         {
-            // Only the tab with exactly this text survives. The rename below must come after this
-            // loop.
-            foreach (TabPage tp in cmdBack16.TabPages)
+            // Only the tab with exactly this text survives, shown first so that it stays shown. The
+            // rename below must come after this loop, which runs over a copy of the pages since it
+            // removes them.
+            cmdBack16.SelectedTab = tblValidate197;
+            foreach (TabPage tp in cmdBack16.TabPages.Cast<TabPage>().ToList())
             {
                 if (tp.Text != "Validate 197 Certificate")
                 {
@@ -414,6 +416,7 @@ namespace LinkAadharStatus
             rdDeducteeCertificate.Text = "Based On Excel";
             rdDeducteeCertificate.Checked = true;
             lblBasedOnExcel.Text = "";
+            lblDownloadTemplate.Visible = true;
             // Export, Bulk Verification and Display start disabled and are enabled in order:
             // Display after a file is chosen, Bulk Verification after Display, Export when a run
             // ends or the connection drops.
@@ -731,6 +734,8 @@ namespace LinkAadharStatus
                 excel.Workbooks.Add();
 
                 Excel._Worksheet workSheet = excel.ActiveSheet;
+                // The sheet that ReadExcelToDataTable reads.
+                workSheet.Name = "ExportP";
 
                 for (int i = 0; i < dt.Columns.Count; i++)
                 {

@@ -164,7 +164,7 @@ Public Class WizardTraces16
 
                     ' The converter receives the jar, zip path, password and output folder. Each
                     ' argument is quoted so spaces and quotes survive.
-                    cmdStartInfo.Arguments = "-jar " & QuoteArgument(Application.StartupPath & "\TRACES-PDF-CONVERTERV1.3L.jar") & " " & QuoteArgument(txtFIleName.Text) & " " & QuoteArgument(txtPassword.Text) & " " & QuoteArgument(strTargetRootPath)
+                    cmdStartInfo.Arguments = "-jar " & QuoteArgument(IO.Path.Combine(Application.StartupPath, "TRACES-PDF-CONVERTERV1.3L.jar")) & " " & QuoteArgument(txtFIleName.Text) & " " & QuoteArgument(txtPassword.Text) & " " & QuoteArgument(strTargetRootPath)
 
 
                     ' This blocks the UI thread until the converter exits.
@@ -188,7 +188,7 @@ Public Class WizardTraces16
                 Dim cmdStartInfo As ProcessStartInfo = New ProcessStartInfo("java")
                 cmdStartInfo.WindowStyle = ProcessWindowStyle.Hidden
 
-                cmdStartInfo.Arguments = "-jar " & QuoteArgument(Application.StartupPath & "\TRACES-PDF-CONVERTERV1.3L.jar") & " " & QuoteArgument(txtFIleName.Text) & " " & QuoteArgument(txtPassword.Text) & " " & QuoteArgument(strTargetRootPath)
+                cmdStartInfo.Arguments = "-jar " & QuoteArgument(IO.Path.Combine(Application.StartupPath, "TRACES-PDF-CONVERTERV1.3L.jar")) & " " & QuoteArgument(txtFIleName.Text) & " " & QuoteArgument(txtPassword.Text) & " " & QuoteArgument(strTargetRootPath)
 
 
                 Process.Start(cmdStartInfo).WaitForExit()
