@@ -51,17 +51,12 @@ Public Class WizardTraces16Tests
         Next
     End Sub
 
-    <Fact>
-    Public Sub B1_OtherYear_WritesFail()
-        Dim folder = RunSilent("2022-2023", "secret")
-        Assert.Equal("Financial year or TAN is not match", File.ReadAllText(Path.Combine(folder, "txtFail.txt")))
-        Assert.False(File.Exists(Path.Combine(folder, "txtSuccess.txt")))
-    End Sub
-
-    <Fact>
-    Public Sub B1_WrongPassword_WritesDotNetZipError()
-        Dim folder = RunSilent("2023-2024", "wrong")
-        Assert.Equal("The password did not match.", File.ReadAllText(Path.Combine(folder, "txtFail.txt")))
+    <Theory>
+    <InlineData("2022-2023", "secret", "Financial year or TAN is not match")>
+    <InlineData("2023-2024", "wrong", "The password did not match.")>
+    Public Sub B1_Errors_WriteFail(fy As String, password As String, failure As String)
+        Dim folder = RunSilent(fy, password)
+        Assert.Equal(failure, File.ReadAllText(Path.Combine(folder, "txtFail.txt")))
         Assert.False(File.Exists(Path.Combine(folder, "txtSuccess.txt")))
     End Sub
 
