@@ -1,13 +1,11 @@
 using System;
 using System.Data;
 using System.Diagnostics;
-using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
 using System.Windows.Forms;
-using NPOI.SS.UserModel;
 using Xunit;
 
 namespace LinkAadharStatus.Tests
@@ -89,11 +87,8 @@ namespace LinkAadharStatus.Tests
 
                 window.Click("btnLowerRateExport");
             }
-            using (var stream = File.OpenRead(file))
-            {
-                var sheet = WorkbookFactory.Create(stream).GetSheetAt(0);
-                Assert.Equal(new[] { "Yes", "Checked", "No", "No" }, Enumerable.Range(1, 4).Select(row => sheet.GetRow(row).GetCell(2).StringCellValue));
-            }
+            var sheet = MainWindowTests.Read(file).GetSheetAt(0);
+            Assert.Equal(new[] { "Yes", "Checked", "No", "No" }, Enumerable.Range(1, 4).Select(row => sheet.GetRow(row).GetCell(2).StringCellValue));
 
             using (var window = new MainWindow())
             {

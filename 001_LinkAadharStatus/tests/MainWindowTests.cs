@@ -76,7 +76,7 @@ namespace LinkAadharStatus.Tests
             Assert.Null(sheet.GetRow(4)?.GetCell(0));
         }
 
-        private static IWorkbook Read(string file)
+        internal static IWorkbook Read(string file)
         {
             using (var stream = File.OpenRead(file))
                 return WorkbookFactory.Create(stream);
