@@ -157,6 +157,9 @@ namespace LinkAadharStatus
             int intindex;
 
             int.TryParse(dblcolumnindex.ToString(), out intindex);          
+            // Past "ZZ" (702) the name is the name of the leading part and one more letter.
+            if (intindex > 702)
+                return getColumnName(Math.Truncate((dblcolumnindex - 1) / 26)) + getColumnName((intindex - 1) % 26 + 1);
             double dblvalue;
             string strfirstcolumn=null;
             string strsecondcolumn = null ;

@@ -121,10 +121,11 @@ namespace LinkAadharStatus
                             break;
                         }
                         i++;
-                        // The scan reached the end without finding an unchecked row, so the file
-                        // is opened and the process ends.
+                        // The scan reached the end without finding an unchecked row, so the rows are
+                        // saved, the file is opened and the process ends.
                         if (i == dtExcelsheet.Rows.Count) 
                         {
+                            ExportToExcel(dtExcelsheet, strFilePath);
                             MessageBox.Show("Aadhar Pan Already Validated Successfully.", strMessageboxHeading, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                             lblStatus.Text = "Wait While Generating Excel File";
                             OpenAadharPanCorrectionFile();
@@ -208,6 +209,7 @@ namespace LinkAadharStatus
         private DataTable ReadExcelToDataTable(string excelPath)
         {
             lblStatus.Text = "Read Excel File";
+            OleDbConnection cn = null;
             try
             {
                 string strcon = null;
@@ -227,7 +229,7 @@ namespace LinkAadharStatus
                     strcon = @"Provider=Microsoft.ACE.OLEDB.12.0;" + @"Data Source=" + excelPath + ";" + @"Extended Properties='Excel 12.0 Xml;HDR=NO;IMEX=1'";
                 }
 
-                OleDbConnection cn = new OleDbConnection(strcon);
+                cn = new OleDbConnection(strcon);
                 cn.ConnectionString = strcon;
                 cn.Open();
                 
@@ -277,6 +279,8 @@ namespace LinkAadharStatus
                 return tb;
             }
             catch (Exception ex) { throw ex; }
+            // The workbook is let go on the error path too.
+            finally { if (cn != null) cn.Close(); }
         }
         private void btnAadharPanValidate_Click(object sender, EventArgs e)
         {
@@ -288,7 +292,9 @@ namespace LinkAadharStatus
                 MessageBox.Show("Please Check your internet connection", strMessageboxHeading, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             lblStatus.Text = "";
             strFilePath = txtExcelFilePath.Text;
-            dtExcelsheet = ReadExcelToDataTable(strFilePath);
+            try { dtExcelsheet = ReadExcelToDataTable(strFilePath); }
+            // A file that can't be read leaves the button to try another.
+            catch { btnAadharPanValidate.Enabled = true; throw; }
             WebPageLoad();
         }
         /// <summary>
@@ -384,6 +390,7 @@ namespace LinkAadharStatus
             }
             catch (Exception Ex)
             {
+                commonmodule.KillProcess();
                 throw Ex;
             }
         }

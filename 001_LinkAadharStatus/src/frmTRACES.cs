@@ -208,6 +208,7 @@ namespace LinkAadharStatus
                     lblPlsWait.Refresh();
                     btnLowerRateExport.Enabled = true;
                     webBrowser3.DocumentCompleted -= webBrowser3_DocumentCompleted;
+                    return;
                 }
 
                 // From here until a result resets it to 1, further loads of the status page reuse
@@ -297,8 +298,7 @@ namespace LinkAadharStatus
                     lblBasedOnExcel.Text = "Exported Excel File Successfully!!";
                     lblBasedOnExcel.Refresh();
                     btnLowerRateExport.Enabled = true;
-                    // Blocks the UI until the opened process exits. Any exception is swallowed.
-                    p.WaitForExit();
+                    // Any exception is swallowed.
                 }
                 else
                 {
@@ -347,9 +347,9 @@ namespace LinkAadharStatus
 
                 oRange.Delete();
 
-                // The 1 is appended as text, not added, so 50 rows give "B1:B501". The "0" format
-                // keeps 12-digit Aadhaar numbers from showing in scientific notation.
-                oSheet.Range["B1:B" + DataTable.Rows.Count.ToString() + 1.ToString()].NumberFormat = "0";
+                // The header and the data rows, so 50 rows give "B1:B51". The "0" format keeps
+                // 12-digit Aadhaar numbers from showing in scientific notation.
+                oSheet.Range["B1:B" + (DataTable.Rows.Count + 1).ToString()].NumberFormat = "0";
 
                 // column headings               
                 object[] headings = new object[iColCnt];
@@ -386,6 +386,7 @@ namespace LinkAadharStatus
             }
             catch (Exception ex)
             {
+                commonmodule.KillProcess();
                 throw ex;
             }
         }
@@ -534,6 +535,7 @@ namespace LinkAadharStatus
         private System.Data.DataTable ReadExcelToDataTable(string excelPath)
         {
             lblBasedOnExcel.Text = "Read Excel File";
+            OleDbConnection oconn = null;
             try
             {  
                 string connectionString = null;
@@ -555,7 +557,7 @@ namespace LinkAadharStatus
                               "Extended Properties='Excel 12.0 Xml;HDR=NO;IMEX=1'";
                 }
 
-                OleDbConnection oconn = new OleDbConnection(connectionString);
+                oconn = new OleDbConnection(connectionString);
                 oconn.ConnectionString = connectionString;
                 oconn.Open();
 
@@ -639,6 +641,12 @@ namespace LinkAadharStatus
                     MessageBox.Show("Kindly select proper excel file\nOr refer template file(Download Template)", strProductName, MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                  throw ex;
+            }
+            finally
+            {
+                // The workbook is let go on the error path too.
+                if (oconn != null)
+                    oconn.Close();
             }
         }
 
@@ -744,7 +752,7 @@ namespace LinkAadharStatus
 
                     if (colorColumnName.Contains(dt.Columns[i].ColumnName))
                     {
-                        workSheet.Cells[1, i + 1].font.Color = System.Drawing.Color.Red;
+                        workSheet.Cells[1, i + 1].font.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red);
                     }
 
                     workSheet.Cells[1, i + 1].EntireRow.Font.Bold = true;
@@ -853,9 +861,20 @@ namespace LinkAadharStatus
             lblBasedOnExcel.Refresh();
 
             strFilePath = txtFile.Text;
-            // ReadExcelToDataTable rethrows after its message, so on a bad file the rest of this
-            // handler does not run and the controls disabled above stay disabled.
-            dtExcelsheet = ReadExcelToDataTable(strFilePath);
+            try
+            {
+                dtExcelsheet = ReadExcelToDataTable(strFilePath);
+            }
+            catch
+            {
+                // ReadExcelToDataTable has shown its message; the file can be chosen again.
+                txtFile.Enabled = true;
+                btnOpen.Enabled = true;
+                btnDisplayRecords.Enabled = true;
+                lblDownloadTemplate.Visible = true;
+                lblPlsWait.Visible = false;
+                return;
+            }
 
             // The grid is bound to the same table, so Yes and No written by PrintAadharPanValue
             // appear in it directly.

@@ -82,14 +82,18 @@ namespace LinkAadharStatus.Tests
             using (var window = new MainWindow())
             {
                 window.Open(repeated);
-                Assert.NotNull(Record.Exception(() => window.Click("btnDisplayRecords")));
+                window.Click("btnDisplayRecords");
                 Assert.Contains("Column 'PAN, Aadhar' is constrained to be unique", window.Messages[1]);
                 Assert.Equal("Kindly check in excel file having duplicate Pan and Aadhar.", window.Messages[2]);
+                // Another file can be chosen and displayed.
+                Assert.True(window.Control<TextBox>("txtFile").Enabled);
+                Assert.True(window.Control<Button>("btnOpen").Enabled);
+                Assert.True(window.Control<Button>("btnDisplayRecords").Enabled);
             }
             using (var window = new MainWindow())
             {
                 window.Open(otherSheet);
-                Assert.NotNull(Record.Exception(() => window.Click("btnDisplayRecords")));
+                window.Click("btnDisplayRecords");
                 Assert.StartsWith("Kindly select proper excel file", window.Messages.Last());
             }
         }

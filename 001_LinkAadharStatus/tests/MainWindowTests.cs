@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using NPOI.HSSF.UserModel;
+using NPOI.HSSF.Util;
 using NPOI.SS.UserModel;
 using Xunit;
 
@@ -43,6 +44,7 @@ namespace LinkAadharStatus.Tests
             var header = sheet.GetRow(0);
             Assert.Equal(new[] { "PAN", "Aadhar", "Remarks" }, header.Cells.Select(cell => cell.StringCellValue));
             Assert.All(header.Cells, cell => Assert.True(cell.CellStyle.GetFont(sheet.Workbook).IsBold));
+            Assert.All(header.Cells, cell => Assert.Equal(HSSFColor.Red.Index, cell.CellStyle.GetFont(sheet.Workbook).Color));
         }
 
         [Fact]
@@ -74,6 +76,15 @@ namespace LinkAadharStatus.Tests
             Assert.Equal("No", sheet.GetRow(2).GetCell(2).StringCellValue);
             Assert.Equal(CellType.Blank, sheet.GetRow(3)?.GetCell(0)?.CellType ?? CellType.Blank);
             Assert.Null(sheet.GetRow(4)?.GetCell(0));
+
+            // An .xls sheet ends at row 65,536; the number format stops at the last data row.
+            for (int row = 2; row < 7000; row++)
+                table.Rows.Add("PAN" + row, row.ToString(), "");
+            using (var window = new MainWindow())
+                window.Form.ExportToExcel(table, file);
+            sheet = Read(file).GetSheetAt(0);
+            Assert.Equal("PAN6999", sheet.GetRow(7000).GetCell(0).StringCellValue);
+            Assert.Equal(7000, sheet.LastRowNum);
         }
 
         internal static IWorkbook Read(string file)

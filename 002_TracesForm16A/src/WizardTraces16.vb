@@ -24,16 +24,18 @@ Public Class WizardTraces16
 
     Private Sub btnZipBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnZipBrowse.Click
         Try
-            blnCancelEvent = False
+            ' The resets below start no run; choosing a folder afterwards does.
+            blnCancelEvent = True
             btnExp16A.Enabled = True
             txtPassword.Text = ""
-            txtCustomBrowse.Text = ""
+            txtCustomBrowse.Text = Application.StartupPath
             rdDefault.Checked = True
             lblDefaultPath.Visible = True
             Me.dtCD.Clear()
             ' Clearing the columns also removes lnk, so it can be added again on the next run.
             Me.DataGridView1.Columns.Clear()
             Me.dtCD.Columns.Clear()
+            blnCancelEvent = False
             Dim ofile As New OpenFileDialog
             ofile.Filter = "ZIP files (*.zip)|*.zip"
             ofile.ShowDialog()
@@ -110,6 +112,7 @@ Public Class WizardTraces16
                         End
                     Else
                         MessageBox.Show(ex.Message, "TRACES Form 16 / 16A", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
                     End If
                 End Try
 
@@ -137,7 +140,8 @@ Public Class WizardTraces16
 
             thePDFFiles = IO.Directory.GetFiles(strTargetRootPath, "*.pdf")
             If thePDFFiles.Length > 0 Then
-                If MessageBox.Show("Directory already contains certificates.Do you want to delete and regenerate certificates?", "TRACES Form 16 / 16A", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
+                ' In silent mode the certificates are regenerated without asking.
+                If blnHideMessage OrElse MessageBox.Show("Directory already contains certificates.Do you want to delete and regenerate certificates?", "TRACES Form 16 / 16A", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                     Dim dirs As IEnumerable = System.IO.Directory.EnumerateDirectories(txtCustomBrowse.Text, "*.*", SearchOption.TopDirectoryOnly)
 
                     Dim objPath As System.IO.DirectoryInfo = New IO.DirectoryInfo(txtCustomBrowse.Text)
@@ -145,9 +149,8 @@ Public Class WizardTraces16
                     Dim i As Integer = 0
 
                     For i = 0 To subDirs.Length - 1
-                        ' "ExtractFile_" is 12 characters long. Every other subfolder of the
-                        ' output folder is deleted, not only the current TAN_FY_PartA.
-                        If Mid(subDirs(i).Name, 1, 12) <> "ExtractFile_" Then
+                        ' Only the current TAN_FY_PartA is deleted; other results stay.
+                        If subDirs(i).Name = cmdArgTAN + "_" + cmdArgFY + "_" + "PartA" Then
                             subDirs(i).Delete(True)
                         End If
                     Next
@@ -167,9 +170,12 @@ Public Class WizardTraces16
                     cmdStartInfo.Arguments = "-jar " & QuoteArgument(IO.Path.Combine(Application.StartupPath, "TRACES-PDF-CONVERTERV1.3L.jar")) & " " & QuoteArgument(txtFIleName.Text) & " " & QuoteArgument(txtPassword.Text) & " " & QuoteArgument(strTargetRootPath)
 
 
-                    ' This blocks the UI thread until the converter exits.
-                    Process.Start(cmdStartInfo).WaitForExit()
+                    ' This blocks the UI thread until the converter exits. A failed converter ends
+                    ' the run as an error.
+                    Dim converter As Process = Process.Start(cmdStartInfo)
+                    converter.WaitForExit()
                     lblWait.Visible = False
+                    If converter.ExitCode <> 0 Then Throw New Exception("PDF converter failed with exit code " & converter.ExitCode)
                     If Not blnHideMessage Then
                         MessageBox.Show("PDF file is successfully Created.  Path:-" & strTargetRootPath, "TRACES Form 16 / 16A", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
@@ -191,8 +197,10 @@ Public Class WizardTraces16
                 cmdStartInfo.Arguments = "-jar " & QuoteArgument(IO.Path.Combine(Application.StartupPath, "TRACES-PDF-CONVERTERV1.3L.jar")) & " " & QuoteArgument(txtFIleName.Text) & " " & QuoteArgument(txtPassword.Text) & " " & QuoteArgument(strTargetRootPath)
 
 
-                Process.Start(cmdStartInfo).WaitForExit()
+                Dim converter As Process = Process.Start(cmdStartInfo)
+                converter.WaitForExit()
                 lblWait.Visible = False
+                If converter.ExitCode <> 0 Then Throw New Exception("PDF converter failed with exit code " & converter.ExitCode)
                 If Not blnHideMessage Then
                     MessageBox.Show("PDF file is successfully Created.  Path:-" & strTargetRootPath, "TRACES Form 16 / 16A", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
@@ -290,6 +298,7 @@ Public Class WizardTraces16
                 CreateErrorFile(ex.Message)
                 End
             Else
+                blnCancelEvent = True
                 txtCustomBrowse.Text = ""
                 MessageBox.Show(ex.Message, "TRACES Form 16 / 16A", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
@@ -394,14 +403,13 @@ Public Class WizardTraces16
             ' unaffected.
             arrDtl = Split(RQ(strLine), "^")
 
-            ' The header must split into exactly 33 fields. Otherwise a message is shown and the
-            ' method returns without throwing.
+            ' The header must split into exactly 33 fields. Otherwise the method throws, and the
+            ' caller shows the message or writes it to txtFail.txt.
             If arrDtl.Length <> 33 Then
-                MessageBox.Show("Selected file is invalid", "TRACES Form 16 / 16A", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 objFile.Close()
                 objFile.Dispose()
                 txtFIleName.Text = ""
-                Exit Sub
+                Throw New Exception("Selected file is invalid")
 
             End If
             ' The quarter comes from characters 5-6 of fields 26 and 27. If no pair matches,
@@ -487,9 +495,9 @@ Public Class WizardTraces16
     Private Sub rdDefault_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdDefault.CheckedChanged
         If rdDefault.Checked Then
             btnBrowse.Enabled = False
-            ' Clearing the folder box raises TextChanged. That calls MyExtract while
-            ' blnCancelEvent is False.
-            txtCustomBrowse.Clear()
+            ' Default path = folder where the executable resides. Setting the folder box raises
+            ' TextChanged. That calls MyExtract while blnCancelEvent is False.
+            txtCustomBrowse.Text = Application.StartupPath
             lblDefaultPath.Visible = True
         End If
     End Sub

@@ -2,11 +2,14 @@
 // be had here, so this assembly carries that name with only the types and members that
 // LinkAadharStatus calls, and does their work on .xls and .xlsx files through NPOI: it opens and
 // saves workbooks by the file's extension, clears ranges, writes values as Excel takes typed-in
-// values, and sets bold text, number formats and column widths. Colours are taken and not drawn.
+// values, and sets bold text, font colours, number formats and column widths. As Excel, it refuses
+// an address past the sheet's last row or column and a colour that isn't an OLE colour number.
+// Fill colours are taken and not drawn.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
+using System.Runtime.InteropServices;
 using NPOI.HSSF.UserModel;
 using NPOI.SS.UserModel;
 using NPOI.SS.Util;
@@ -162,8 +165,9 @@ namespace Microsoft.Office.Interop.Excel
             if (cell is Range range)
                 return range;
             var address = CellRangeAddress.ValueOf(cell.ToString());
-            return new Range(this, address.FirstRow, address.FirstColumn,
-                Math.Min(address.LastRow, LastRow), Math.Min(address.LastColumn, LastColumn));
+            if (address.LastRow > LastRow || address.LastColumn > LastColumn)
+                throw new COMException("Exception from HRESULT: 0x800A03EC", unchecked((int)0x800A03EC));
+            return new Range(this, address.FirstRow, address.FirstColumn, address.LastRow, address.LastColumn);
         }
     }
 
@@ -297,7 +301,25 @@ namespace Microsoft.Office.Interop.Excel
                 cell.CellStyle = worksheet.Workbook.Restyle(cell.CellStyle, change, apply);
         }
 
-        internal IFont CreateFont() => worksheet.Workbook.Book.CreateFont();
+        // A new font like the style's own, with one change.
+        internal void Refont(ICellStyle style, Action<IFont> apply)
+        {
+            var book = worksheet.Workbook.Book;
+            var font = book.CreateFont();
+            font.CloneStyleFrom(style.GetFont(book));
+            apply(font);
+            style.SetFont(font);
+        }
+
+        // An OLE colour is 0x00BBGGRR; an .xls file holds the nearest colour of its palette.
+        internal void SetFontColor(IFont font, int ole)
+        {
+            byte red = (byte)ole, green = (byte)(ole >> 8), blue = (byte)(ole >> 16);
+            if (worksheet.Workbook.Book is HSSFWorkbook book)
+                font.Color = book.GetCustomPalette().FindSimilarColor(red, green, blue).Indexed;
+            else
+                ((NPOI.XSSF.UserModel.XSSFFont)font).SetColor(new NPOI.XSSF.UserModel.XSSFColor(new[] { red, green, blue }));
+        }
 
         private Range CellRange(int row, int column) =>
             new Range(worksheet, Top + row - 1, Left + column - 1, Top + row - 1, Left + column - 1);
@@ -358,19 +380,22 @@ namespace Microsoft.Office.Interop.Excel
             this.range = range;
         }
 
-        public object Color { get; set; }
+        // Excel takes a number here: any other value, such as a System.Drawing.Color, is refused.
+        public object Color
+        {
+            set
+            {
+                int ole = Convert.ToInt32(value);
+                range.Restyle("color " + ole, style => range.Refont(style, font => range.SetFontColor(font, ole)));
+            }
+        }
 
         public object Bold
         {
             set
             {
                 bool bold = Convert.ToBoolean(value);
-                range.Restyle("bold " + bold, style =>
-                {
-                    var font = range.CreateFont();
-                    font.IsBold = bold;
-                    style.SetFont(font);
-                });
+                range.Restyle("bold " + bold, style => range.Refont(style, font => font.IsBold = bold));
             }
         }
     }
