@@ -25,15 +25,13 @@ namespace LinkAadharStatus
         public void StoreExcelProcess()
         {
             Process[] oArryProcess = null;
-            Process oProcess = null;
             aryExcel.Clear();
             try
             {
                 oArryProcess = Process.GetProcessesByName("Excel");
 
-                foreach (Process p in oArryProcess)
+                foreach (Process oProcess in oArryProcess)
                 {
-                    oProcess = p;
                     aryExcel.Add(oProcess.Id);
                 }
             }
@@ -47,14 +45,12 @@ namespace LinkAadharStatus
         public void GetExcelProcess()
         {
             Process[] oArryProcess = null;
-            Process oProcess = null;
             try
             {
                 oArryProcess = Process.GetProcessesByName("Excel");
 
-                foreach (Process p in oArryProcess)
+                foreach (Process oProcess in oArryProcess)
                 {
-                    oProcess = p;
                     // Call StoreExcelProcess before starting Excel and this after. The first
                     // process whose ID was not recorded is taken, so if another Excel starts in
                     // between, either one may be picked.
@@ -75,14 +71,12 @@ namespace LinkAadharStatus
         public void KillProcess()
         {
             Process[] oArryProcess = null;
-            Process oProcess = null;
             try
             {
                 oArryProcess = Process.GetProcessesByName("Excel");
 
-                foreach (Process p in oArryProcess)
+                foreach (Process oProcess in oArryProcess)
                 {
-                    oProcess = p;
                     // IDs are compared as strings. Only the one stored process is killed; no other
                     // Excel process is touched.
                     if (strProcessID == oProcess.Id.ToString())
