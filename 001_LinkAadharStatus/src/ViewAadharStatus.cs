@@ -28,20 +28,20 @@ namespace LinkAadharStatus
         string strPanValid = "ABCDE1234F", strAadharValid = "123456789012";
         string strMessageboxHeading = "AadharPanValidate";
         /// <summary>
-        /// i is the next row to scan; after a row is picked it has already moved past it, so the
-        /// row being checked is i - 1, kept in j. CntValidPA is 1 only when the previous row is
-        /// finished and a new one may be picked.
+        /// intNextRow is the next row to scan; after a row is picked it has already moved past it,
+        /// so the row being checked is intNextRow - 1, kept in intLastCheckedRow. CntValidPA is 1
+        /// only when the previous row is finished and a new one may be picked.
         /// </summary>
-        int i = 0; int j = 0; int CntValidPA = 1;
+        int intNextRow = 0; int intLastCheckedRow = 0; int CntValidPA = 1;
         CommonModule commonmodule = new CommonModule();
         public ViewAadharStatus()
         {
             InitializeComponent();
         }
         /// <summary>
-        /// Acts on the page text after each load. A result is stored in column 2 of row i - 1 and
-        /// the page is reloaded. An expired session retries the same row. Otherwise the form is
-        /// filled and submitted.
+        /// Acts on the page text after each load. A result is stored in column 2 of row
+        /// intNextRow - 1 and the page is reloaded. An expired session retries the same row.
+        /// Otherwise the form is filled and submitted.
         /// </summary>
         public void PrintAadharPanValue(string strPanValid, string strAadharValid)
         {
@@ -50,17 +50,18 @@ namespace LinkAadharStatus
             if (strpagesource.Contains("Your PAN is linked to Aadhaar Number"))
             {
                 CntValidPA = 1;
-                // i has already moved past the row being checked, so its result goes to i - 1.
-                j = i - 1;
-                dtExcelsheet.Rows[j][2] = "Yes";
+                // intNextRow has already moved past the row being checked, so its result goes to
+                // intNextRow - 1.
+                intLastCheckedRow = intNextRow - 1;
+                dtExcelsheet.Rows[intLastCheckedRow][2] = "Yes";
                 Thread.Sleep(1000);
                 WebPageLoad();
             }
             if ((strpagesource.Contains("Invalid PAN. Please retry") || strpagesource.Contains("Invalid PAN or Aadhaar Number") || strpagesource.Contains("Link Aadhaar request is not found for the given PAN and Aadhaar Number")) || strpagesource.Contains("PAN does not exist."))
             {
                 CntValidPA = 1;
-                j = i - 1;
-                dtExcelsheet.Rows[j][2] = "No";
+                intLastCheckedRow = intNextRow - 1;
+                dtExcelsheet.Rows[intLastCheckedRow][2] = "No";
                 Thread.Sleep(1000);
                 WebPageLoad();
             }
@@ -68,8 +69,8 @@ namespace LinkAadharStatus
             if (strpagesource.Contains("Session has expired"))
             {
                 CntValidPA = 1;
-                // Stepping i back makes the next scan pick this same row again.
-                i--;
+                // Stepping intNextRow back makes the next scan pick this same row again.
+                intNextRow--;
                 WebPageLoad();
             }
             if (strpagesource.Contains("Please enter PAN"))
@@ -102,7 +103,7 @@ namespace LinkAadharStatus
         /// </summary>
         private void webBrowser1_DocumentCompleted(object sender, WebBrowserDocumentCompletedEventArgs e)
         {
-            lblStatus.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + i.ToString();
+            lblStatus.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + intNextRow.ToString();
             if (e.Url.ToString().Contains("https://www1.incometaxindiaefiling.gov.in/e-FilingGS/Services/ViewAadhaarLinkStatus.html"))
             {
                 bool blnRecordFound = false;
@@ -110,20 +111,20 @@ namespace LinkAadharStatus
                 {
                     // Rows with column 2 already filled are skipped, so a rerun on a saved file
                     // resumes at the first unchecked row.
-                    while (dtExcelsheet.Rows.Count > i)
+                    while (dtExcelsheet.Rows.Count > intNextRow)
                     {
-                        if (dtExcelsheet.Rows[i][2].ToString() == "")
+                        if (dtExcelsheet.Rows[intNextRow][2].ToString() == "")
                         {
-                            strPanValid = dtExcelsheet.Rows[i][0].ToString();
-                            strAadharValid = dtExcelsheet.Rows[i][1].ToString();
-                            i++;
+                            strPanValid = dtExcelsheet.Rows[intNextRow][0].ToString();
+                            strAadharValid = dtExcelsheet.Rows[intNextRow][1].ToString();
+                            intNextRow++;
                             blnRecordFound = true;
                             break;
                         }
-                        i++;
+                        intNextRow++;
                         // The scan reached the end without finding an unchecked row, so the rows are
                         // saved, the file is opened and the process ends.
-                        if (i == dtExcelsheet.Rows.Count) 
+                        if (intNextRow == dtExcelsheet.Rows.Count) 
                         {
                             ExportToExcel(dtExcelsheet, strFilePath);
                             MessageBox.Show("Aadhar Pan Already Validated Successfully.", strMessageboxHeading, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
@@ -132,13 +133,13 @@ namespace LinkAadharStatus
                             lblStatus.Text = "";
                             Environment.Exit(0);
                         }
-                        lblStatus.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + i.ToString();
+                        lblStatus.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + intNextRow.ToString();
                     }
                 }
 
                 // Reached when no rows are left and the last checked row has a result: save all
                 // rows, open the file, exit.
-                if (!blnRecordFound && dtExcelsheet.Rows[j][2].ToString() != "" && CntValidPA == 1)
+                if (!blnRecordFound && dtExcelsheet.Rows[intLastCheckedRow][2].ToString() != "" && CntValidPA == 1)
                 {
                     lblStatus.Text = "Wait while export records in excel..";
                     ExportToExcel(dtExcelsheet, strFilePath);

@@ -33,34 +33,31 @@ namespace LinkAadharStatus
 
         /// <summary>
         /// Index of the next row to scan in dtExcelsheet. After a row is picked, the row being
-        /// checked is i - 1.
+        /// checked is intNextRow - 1.
         /// </summary>
-        int i = 0;
+        int intNextRow = 0;
         /// <summary>
-        /// Index of the row that last received a result. j &gt; 0 means partial results exist that
-        /// are worth exporting.
+        /// Index of the row that last received a result. intLastCheckedRow &gt; 0 means partial
+        /// results exist that are worth exporting.
         /// </summary>
-        int j = 0;
+        int intLastCheckedRow = 0;
 
         /// <summary>
         /// 1 means the next status-page load picks a new pending row. Any other value means the
         /// current row is still in progress, so later loads of the same page skip the row scan.
         /// </summary>
         int CntValidPA = 1;
-        int m = 1;
 
         CommonModule commonmodule = new CommonModule();
 
         private void WebPageLoad()
         {
-            m = j;
-
-            if (m < dtGridCertificate.Rows.Count - 1)
+            if (intLastCheckedRow < dtGridCertificate.Rows.Count - 1)
             {
-                if (m > 7)
+                if (intLastCheckedRow > 7)
                 {
-                    // Keeps the current row on screen, e.g. m = 10 puts row 3 at the top.
-                    dtGridCertificate.FirstDisplayedScrollingRowIndex = m - 7;
+                    // Keeps the current row on screen, e.g. row 10 puts row 3 at the top.
+                    dtGridCertificate.FirstDisplayedScrollingRowIndex = intLastCheckedRow - 7;
                 }
             }
 
@@ -109,7 +106,7 @@ namespace LinkAadharStatus
             {
                 MessageBox.Show("Please check your internet connection", strProductName, MessageBoxButtons.OK, MessageBoxIcon.Information);
 
-                if (j > 0)
+                if (intLastCheckedRow > 0)
                 {
                     MessageBox.Show("Kindly click on 'Export' and Save with excel file.\nAfter gets internet connection we can continue\nWith pending Pan-Adhar Link Status.", strProductName, MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
@@ -128,7 +125,7 @@ namespace LinkAadharStatus
             {
                 btnLowerRateExport.Enabled = true;
 
-                if (j > 0)
+                if (intLastCheckedRow > 0)
                 {
                     lblReferTemplate.Refresh();
                     lblReferTemplate.Text = " Note :- Kindly click on 'Export' and Save with excel file.\n              After gets internet connection we can continue \n              With pending Pan-Aadhar Link Status.";
@@ -145,8 +142,8 @@ namespace LinkAadharStatus
 
         private void webBrowser3_DocumentCompleted(object sender, WebBrowserDocumentCompletedEventArgs e)
         {
-            // i counts rows scanned, not rows answered.
-            lblBasedOnExcel.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + i.ToString();
+            // intNextRow counts rows scanned, not rows answered.
+            lblBasedOnExcel.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + intNextRow.ToString();
 
             if (!CheckForInternetConnection())
             {
@@ -162,22 +159,22 @@ namespace LinkAadharStatus
 
                 if (CntValidPA == 1)
                 {
-                    while (dtExcelsheet.Rows.Count > i)
+                    while (dtExcelsheet.Rows.Count > intNextRow)
                     {
                         // Column 2 is Remarks. An empty value marks a pending row, so a file
                         // exported midway can be reopened and resumed.
-                        if (dtExcelsheet.Rows[i][2].ToString() == "")  
+                        if (dtExcelsheet.Rows[intNextRow][2].ToString() == "")  
                         {
-                            strPanValid = dtExcelsheet.Rows[i][0].ToString();
-                            strAadharValid = dtExcelsheet.Rows[i][1].ToString();
-                            i = i + 1;
+                            strPanValid = dtExcelsheet.Rows[intNextRow][0].ToString();
+                            strAadharValid = dtExcelsheet.Rows[intNextRow][1].ToString();
+                            intNextRow = intNextRow + 1;
                             IsPendingRowFound = true;
                             break;
                         }
                         else
                         {
-                            i = i + 1;
-                            if (i == dtExcelsheet.Rows.Count)
+                            intNextRow = intNextRow + 1;
+                            if (intNextRow == dtExcelsheet.Rows.Count)
                             {
                                 MessageBox.Show("Aadhar Pan Already Validated Successfully.", strProductName, MessageBoxButtons.OK, MessageBoxIcon.Information);
                                 btnLowerRateExport.Enabled = true;
@@ -189,13 +186,14 @@ namespace LinkAadharStatus
                                 webBrowser3.DocumentCompleted -= webBrowser3_DocumentCompleted;
                             }
 
-                            lblBasedOnExcel.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + i.ToString();
+                            lblBasedOnExcel.Text = "Total Records : " + dtExcelsheet.Rows.Count.ToString() + " / " + intNextRow.ToString();
                         }
                     }
                 }
 
-                // j is still 0 on a first run where every Remarks was already filled.
-                if (!IsPendingRowFound && dtExcelsheet.Rows[j][2].ToString() != "" && CntValidPA == 1)
+                // intLastCheckedRow is still 0 on a first run where every Remarks was already
+                // filled.
+                if (!IsPendingRowFound && dtExcelsheet.Rows[intLastCheckedRow][2].ToString() != "" && CntValidPA == 1)
                 {
                     MessageBox.Show("Aadhar Pan Validate Successfully.", strProductName, MessageBoxButtons.OK, MessageBoxIcon.Information);
                     btnLowerRateExport.Enabled = true;
@@ -212,7 +210,7 @@ namespace LinkAadharStatus
                 }
 
                 // From here until a result resets it to 1, further loads of the status page reuse
-                // the current row instead of advancing i.
+                // the current row instead of advancing intNextRow.
                 CntValidPA = CntValidPA + 1;
                 PrintAadharPanValue(strPanValid, strAadharValid);
             }
@@ -232,8 +230,8 @@ namespace LinkAadharStatus
             if (strpagesource.Contains("Your PAN is linked to Aadhaar Number"))
             {
                 CntValidPA = 1;
-                j = i - 1;
-                dtExcelsheet.Rows[j][2] = "Yes";
+                intLastCheckedRow = intNextRow - 1;
+                dtExcelsheet.Rows[intLastCheckedRow][2] = "Yes";
                 // Blocks the UI thread for a second before the next row is requested, e.g. 100
                 // rows add at least 100 s.
                 Thread.Sleep(1000);
@@ -245,8 +243,8 @@ namespace LinkAadharStatus
             if (strpagesource.Contains("Invalid PAN. Please retry") || strpagesource.Contains("Invalid PAN or Aadhaar Number") || strpagesource.Contains("Link Aadhaar request is not found for the given PAN and Aadhaar Number") || strpagesource.Contains("PAN does not exist.") || strpagesource.Contains("Authentication Failed.Following could be the reason"))
             {
                 CntValidPA = 1;
-                j = i - 1;
-                dtExcelsheet.Rows[j][2] = "No";
+                intLastCheckedRow = intNextRow - 1;
+                dtExcelsheet.Rows[intLastCheckedRow][2] = "No";
                 Thread.Sleep(1000);
                 WebPageLoad();
             }
@@ -254,9 +252,9 @@ namespace LinkAadharStatus
             if (strpagesource.Contains("Session has expired"))
             {
                 CntValidPA = 1;
-                // Stepping i back makes the next scan start at the same row, whose Remarks is
-                // still empty, so the row is retried.
-                i = i - 1;
+                // Stepping intNextRow back makes the next scan start at the same row, whose Remarks
+                // is still empty, so the row is retried.
+                intNextRow = intNextRow - 1;
                 WebPageLoad();
             }
 
