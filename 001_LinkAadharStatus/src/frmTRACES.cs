@@ -199,8 +199,6 @@ namespace LinkAadharStatus
                     btnLowerRateExport.Enabled = true;
                     MessageBox.Show("Please Click On 'Export'", strProductName, MessageBoxButtons.OK, MessageBoxIcon.Information);
                     lblBasedOnExcel.Text = "";
-
-                    lblBasedOnExcel.Text = "";
                     lblPlsWait.Refresh();
                     lblPlsWait.Text = "Please Click On Export";
                     lblPlsWait.Refresh();
@@ -334,14 +332,11 @@ namespace LinkAadharStatus
 
                 oBook = oExcel.Workbooks.Open(ExcelFilePath);
 
-                string[] strSheetName = new string[oBook.Worksheets.Count];
-
-                int intSheetCount = 1;
-                oSheet = oBook.Sheets[intSheetCount];
+                oSheet = oBook.Sheets[1];
 
                 // Clears everything below the header row, up to the 65,536-row limit of the .xls
                 // format. Deleting the range shifts any cells below it up.
-                oRange = (Excel.Range)oSheet.Range["A2", "CZ65536"];
+                oRange = oSheet.Range["A2", "CZ65536"];
 
                 oRange.Delete();
 
@@ -458,7 +453,7 @@ namespace LinkAadharStatus
             string sHeaders = "";
 
             for (int j = 0; j < dGV.Columns.Count; j++)
-                sHeaders = sHeaders.ToString() + Convert.ToString(dGV.Columns[j].HeaderText) + "\t";
+                sHeaders = sHeaders + Convert.ToString(dGV.Columns[j].HeaderText) + "\t";
 
             stOutput += sHeaders + "\r\n";
             // Export data.   
@@ -467,18 +462,17 @@ namespace LinkAadharStatus
                 string stLine = "";
 
                 for (int j = 0; j < dGV.Rows[i].Cells.Count; j++)
-                    stLine = stLine.ToString() + Convert.ToString(dGV.Rows[i].Cells[j].Value) + "\t";
+                    stLine = stLine + Convert.ToString(dGV.Rows[i].Cells[j].Value) + "\t";
 
                 stOutput += stLine + "\r\n";
             }
 
-            // Code page 1254 is a single-byte encoding, despite the variable's name.
-            Encoding utf16 = Encoding.GetEncoding(1254);
-            byte[] output = utf16.GetBytes(stOutput);
+            Encoding encoding = Encoding.GetEncoding(1254);
+            byte[] output = encoding.GetBytes(stOutput);
             // Tab-separated text saved under an .xls name in the startup folder.
-            string strInvalidCSV = Application.StartupPath + "/PANVerifiedData.xls";
+            string strVerifiedDataFile = Application.StartupPath + "/PANVerifiedData.xls";
 
-            FileStream fs = new FileStream(strInvalidCSV, System.IO.FileMode.Create);
+            FileStream fs = new FileStream(strVerifiedDataFile, System.IO.FileMode.Create);
             BinaryWriter bw = new BinaryWriter(fs);
             bw.Write(output, 0, output.Length);
             bw.Flush();
@@ -486,7 +480,7 @@ namespace LinkAadharStatus
             fs.Close();
             fs.Dispose();
 
-            Process.Start(strInvalidCSV);
+            Process.Start(strVerifiedDataFile);
         }
 
         private void btnOpen_Click(object sender, EventArgs e)
@@ -499,7 +493,7 @@ namespace LinkAadharStatus
             file.Title = "Please select an Excel file...";
             if (file.ShowDialog() == DialogResult.OK)
             {
-                strExcelFileName = file.FileName.ToString();
+                strExcelFileName = file.FileName;
                 txtFile.Text = strExcelFileName;
 
                 if (string.IsNullOrEmpty(strExcelFileName))
@@ -537,19 +531,19 @@ namespace LinkAadharStatus
             try
             {  
                 string connectionString = null;
-                // Holds the extension, not a sheet name. The comparison is case-sensitive: ".XLS"
-                // or any other extension leaves the connection string null, and Open throws.
-                string sheetName = Path.GetExtension(excelPath);
+                // The comparison is case-sensitive: ".XLS" or any other extension leaves the
+                // connection string null, and Open throws.
+                string extension = Path.GetExtension(excelPath);
                 string query = string.Empty;
                 var sheetnames = new List<string>();
                 sheetnames.Add("ExportP");
 
-                if (sheetName == ".xls")
+                if (extension == ".xls")
                 {
                     connectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + excelPath + ";" +
                               "Extended Properties='Excel 8.0;HDR=NO;IMEX=1'";
                 }
-                else if (sheetName == ".xlsx")
+                else if (extension == ".xlsx")
                 {
                     connectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + excelPath + ";" +
                               "Extended Properties='Excel 12.0 Xml;HDR=NO;IMEX=1'";
@@ -572,7 +566,7 @@ namespace LinkAadharStatus
                 int fields = dr.FieldCount;
 
                 System.Data.DataTable dt = new System.Data.DataTable();
-                string[] colName = new string[fields];
+                string[] rowValues = new string[fields];
 
                 Thread.Sleep(2000);
 
@@ -580,14 +574,14 @@ namespace LinkAadharStatus
                 {
                     // Cleared for each row so that a failed GetValue leaves null instead of the
                     // previous row's value.
-                    Array.Clear(colName, 0, colName.Length);
+                    Array.Clear(rowValues, 0, rowValues.Length);
 
                     int i = 0;
                     while (i < fields)
                     {
                         try
                         {
-                            colName[i] = dr.GetValue(i).ToString().Trim();
+                            rowValues[i] = dr.GetValue(i).ToString().Trim();
                         }
                         catch (Exception)
                         {
@@ -596,9 +590,9 @@ namespace LinkAadharStatus
                     }
                     if (dt.Columns.Count == 0)
                     {
-                        for (int j = 0; j < colName.Count(); j++)
+                        for (int j = 0; j < rowValues.Count(); j++)
                         {
-                            dt.Columns.Add(colName[j].ToString());
+                            dt.Columns.Add(rowValues[j].ToString());
                         }
                         // Column lookup by name ignores case when there is no exact match. A
                         // duplicate PAN and Aadhaar pair then raises the constraint exception
@@ -607,13 +601,13 @@ namespace LinkAadharStatus
                     }
 
                     // Rows with an empty first cell are skipped.
-                    if (colName[0] != "")
+                    if (rowValues[0] != "")
                     {
-                        if (colName.Count() == 3)
+                        if (rowValues.Count() == 3)
                         {
                             // Numeric cells read as text can end in ".00". Every occurrence is
                             // removed, e.g. "123456789012.00" becomes "123456789012".
-                            dt.Rows.Add(colName[0], colName[1].Replace(".00", string.Empty), colName[2]);
+                            dt.Rows.Add(rowValues[0], rowValues[1].Replace(".00", string.Empty), rowValues[2]);
                         }
                     }
                 }
@@ -631,7 +625,7 @@ namespace LinkAadharStatus
                 // headers spelled "PAN" and "Aadhar" get the duplicate hint.
                 if (ex.ToString().Contains("Column 'PAN, Aadhar' is constrained to be unique"))
                 {
-                    MessageBox.Show(ex.Message.ToString(), strProductName, MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    MessageBox.Show(ex.Message, strProductName, MessageBoxButtons.OK, MessageBoxIcon.Error);
                     MessageBox.Show("Kindly check in excel file having duplicate Pan and Aadhar.", strProductName, MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 else
@@ -678,8 +672,8 @@ namespace LinkAadharStatus
         {
             try
             {
-                System.Data.DataTable table = GetEmployeeDataTable();
-                // GetEmployeeDataTable must run first because it fills colorColumnName, which is
+                System.Data.DataTable table = GetTemplateDataTable();
+                // GetTemplateDataTable must run first because it fills colorColumnName, which is
                 // passed here.
                 if (ExportDataTableToExcel(table, Application.StartupPath + "\\LinkPanAadharStatus.xls", "LinkPanAadharStatus.xls", colorColumnName))
                 {
@@ -697,7 +691,7 @@ namespace LinkAadharStatus
         /// Template DataTable with PAN, Aadhar and Remarks columns
         /// </summary>
         /// <returns></returns>
-        private System.Data.DataTable GetEmployeeDataTable()
+        private System.Data.DataTable GetTemplateDataTable()
         {
             System.Data.DataTable dt = new System.Data.DataTable("Table");
 
@@ -770,9 +764,9 @@ namespace LinkAadharStatus
                             else if (dt.Columns[j].DataType.ToString() == "System.Decimal")
                                 workSheet.Cells[i + 2, j + 1] = Convert.ToDecimal(dt.Rows[i][j].ToString());
                             else if (dt.Columns[j].DataType.ToString() == "System.Int32")
-                                workSheet.Cells[i + 2, j + 1] = Convert.ToInt32(dt.Rows[i][j].ToString() == "" ? 0 : Convert.ToInt32(dt.Rows[i][j].ToString()));
+                                workSheet.Cells[i + 2, j + 1] = dt.Rows[i][j].ToString() == "" ? 0 : Convert.ToInt32(dt.Rows[i][j].ToString());
                             else if (dt.Columns[j].DataType.ToString() == "System.Double")
-                                workSheet.Cells[i + 2, j + 1] = Convert.ToDouble(dt.Rows[i][j].ToString() == "" ? 0 : Convert.ToDouble(dt.Rows[i][j].ToString()));
+                                workSheet.Cells[i + 2, j + 1] = dt.Rows[i][j].ToString() == "" ? 0 : Convert.ToDouble(dt.Rows[i][j].ToString());
                             else
                                 workSheet.Cells[i + 2, j + 1] = "'" + dt.Rows[i][j].ToString();
                         }
@@ -805,7 +799,7 @@ namespace LinkAadharStatus
                     if (ex.Message == "Exception from HRESULT: 0x800A03EC") return true;
 
                     if (ex.GetType().FullName.Equals("System.IO.IOException"))
-                        MessageBox.Show(ex.Message.ToString());
+                        MessageBox.Show(ex.Message);
                     else
                         MessageBox.Show("Excel file could not be saved! check filePath", "SalTds");
                     
