@@ -215,9 +215,9 @@ namespace LinkAadharStatus
             {
                 string strcon = null;
                 string extension = Path.GetExtension(excelPath);
-                string Select_Stat = string.Empty;
-                List<string> myDataset = new List<string>();
-                myDataset.Add("AadharPanValidate");
+                string query = string.Empty;
+                List<string> sheetnames = new List<string>();
+                sheetnames.Add("AadharPanValidate");
 
                 // Only .xls and .xlsx are handled; any other extension leaves the connection
                 // string null.
@@ -234,33 +234,33 @@ namespace LinkAadharStatus
                 cn.ConnectionString = strcon;
                 cn.Open();
                 
-                Select_Stat = string.Format("SELECT * FROM [{0}${1}:{2}]", myDataset[0], "A", "C");
-                OleDbCommand cmd = new OleDbCommand(Select_Stat, cn);
+                query = string.Format("SELECT * FROM [{0}${1}:{2}]", sheetnames[0], "A", "C");
+                OleDbCommand cmd = new OleDbCommand(query, cn);
                 cmd.CommandTimeout = 600000;
                 Thread.Sleep(2000);
                 OleDbDataReader reader = cmd.ExecuteReader();
                 int intCount = reader.FieldCount;
                 DataTable tb = new DataTable();
-                string[] dr = new string[intCount];
+                string[] rowValues = new string[intCount];
                 Thread.Sleep(2000);
 
                 while (reader.Read())
                 {
-                    Array.Clear(dr, 0, dr.Length);
+                    Array.Clear(rowValues, 0, rowValues.Length);
 
                     for (int i = 0; i < intCount; i++)
                     {       
                         try
                         {
-                            dr[i] = reader.GetValue(i).ToString().Trim();
+                            rowValues[i] = reader.GetValue(i).ToString().Trim();
                             
                         }
                         catch (Exception) { }
                     }
                     if (tb.Columns.Count == 0)
                     {
-                        for (int i = 0; i < dr.Count(); i++)
-                            tb.Columns.Add(dr[i].ToString());
+                        for (int i = 0; i < rowValues.Count(); i++)
+                            tb.Columns.Add(rowValues[i].ToString());
 
                         // The header needs cells named Pan and Aadhar. Once they form the key, a
                         // repeated pair makes Rows.Add throw.
@@ -268,9 +268,9 @@ namespace LinkAadharStatus
                     }
 
                     // Rows with an empty first cell are skipped.
-                    if (dr[0] != "")
-                        if (dr.Count() == 3)
-                            tb.Rows.Add(dr[0], dr[1].Replace(".00", string.Empty), dr[2]);
+                    if (rowValues[0] != "")
+                        if (rowValues.Count() == 3)
+                            tb.Rows.Add(rowValues[0], rowValues[1].Replace(".00", string.Empty), rowValues[2]);
                 }
                 // The header row was also added as data. Deleting a newly added row removes it, so
                 // row 0 becomes the first pair.
@@ -322,7 +322,7 @@ namespace LinkAadharStatus
             openFileDialog1.Title = "Please select an Excel file...";
             if (openFileDialog1.ShowDialog() == DialogResult.OK)
             {
-                strExcelFileName = openFileDialog1.FileName.ToString();
+                strExcelFileName = openFileDialog1.FileName;
                 txtExcelFilePath.Text = strExcelFileName;
                 if (string.IsNullOrEmpty(strExcelFileName)) MessageBox.Show("Please select an Excel file for proceed with Aadhar pan validate..!", strMessageboxHeading, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
@@ -343,23 +343,21 @@ namespace LinkAadharStatus
 
                 // load excel, and open the workbook
                 commonmodule.StoreExcelProcess();
-                Application Excel = new Application();
+                Application oExcel = new Application();
                 commonmodule.GetExcelProcess();
 
                 Thread.Sleep(1000);
-                Workbook workbook = Excel.Workbooks.Open(this.strFilePath);
+                Workbook workbook = oExcel.Workbooks.Open(this.strFilePath);
 
                 // single worksheet
-                string[] workSheetNames = new string[workbook.Worksheets.Count];
-                int cnt = 1;
-                Microsoft.Office.Interop.Excel.Worksheet workSheet = workbook.Sheets[cnt];
+                Worksheet workSheet = workbook.Sheets[1];
 
-                Range a = workSheet.get_Range("A2", "CZ1048576");
-                a.Delete();
+                Range dataRange = workSheet.get_Range("A2", "CZ1048576");
+                dataRange.Delete();
 
                 // Format "0" shows the 12-digit values in column B in full instead of in exponent
                 // form.
-                Excel.get_Range("B1:B" + (DataTable.Rows.Count + 1).ToString()).NumberFormat = "0";                
+                oExcel.get_Range("B1:B" + (DataTable.Rows.Count + 1).ToString()).NumberFormat = "0";                
                 // column headings               
                 object[] header = new object[columnsCount];
                 for (int i = 0; i < columnsCount; i++)
@@ -382,12 +380,12 @@ namespace LinkAadharStatus
                 workSheet.get_Range((Range)(workSheet.Cells[2, 1]), (Range)(workSheet.Cells[rowsCount + 1, columnsCount])).Value = cells;
 
                 // Keeps Excel from prompting during Save.
-                Excel.DisplayAlerts = false;
+                oExcel.DisplayAlerts = false;
                 workbook.Save();
               
                 commonmodule.KillProcess();
                 commonmodule.releaseObject(workSheet);
-                commonmodule.releaseObject(Excel);
+                commonmodule.releaseObject(oExcel);
             }
             catch (Exception Ex)
             {
