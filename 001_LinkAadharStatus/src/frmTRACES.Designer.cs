@@ -19,7 +19,7 @@ namespace LinkAadharStatus
         {
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(frmTRACES));
             this.btnLogin = new System.Windows.Forms.Button();
-            this.cmdBack16 = new System.Windows.Forms.TabControl();
+            this.tabMain = new System.Windows.Forms.TabControl();
             this.TDSLogin = new System.Windows.Forms.TabPage();
             this.grpInfo = new System.Windows.Forms.GroupBox();
             this.label81 = new System.Windows.Forms.Label();
@@ -268,7 +268,7 @@ namespace LinkAadharStatus
             this.pictureBox1 = new System.Windows.Forms.PictureBox();
             this.openFile = new System.Windows.Forms.OpenFileDialog();
             this.webBrowser3 = new System.Windows.Forms.WebBrowser();
-            this.cmdBack16.SuspendLayout();
+            this.tabMain.SuspendLayout();
             this.TDSLogin.SuspendLayout();
             this.grpInfo.SuspendLayout();
             this.groupBox1.SuspendLayout();
@@ -312,23 +312,23 @@ namespace LinkAadharStatus
             this.btnLogin.UseVisualStyleBackColor = true;
             this.btnLogin.Click += new System.EventHandler(this.btnLogin_Click);
             // 
-            // cmdBack16
+            // tabMain
             // 
-            this.cmdBack16.Controls.Add(this.TDSLogin);
-            this.cmdBack16.Controls.Add(this.RequestConsolidatedTDSTCSStatement);
-            this.cmdBack16.Controls.Add(this.tblPANVerify);
-            this.cmdBack16.Controls.Add(this.tblValidate197);
-            this.cmdBack16.Controls.Add(this.fraForm16ARequest);
-            this.cmdBack16.Controls.Add(this.tblJustrpt);
-            this.cmdBack16.Controls.Add(this.tabDownload);
-            this.cmdBack16.Controls.Add(this.tblReturnStatus);
-            this.cmdBack16.Controls.Add(this.tabPage1);
-            this.cmdBack16.Font = new System.Drawing.Font("Arial", 8F);
-            this.cmdBack16.Location = new System.Drawing.Point(10, 79);
-            this.cmdBack16.Name = "cmdBack16";
-            this.cmdBack16.SelectedIndex = 0;
-            this.cmdBack16.Size = new System.Drawing.Size(792, 380);
-            this.cmdBack16.TabIndex = 18;
+            this.tabMain.Controls.Add(this.TDSLogin);
+            this.tabMain.Controls.Add(this.RequestConsolidatedTDSTCSStatement);
+            this.tabMain.Controls.Add(this.tblPANVerify);
+            this.tabMain.Controls.Add(this.tblValidate197);
+            this.tabMain.Controls.Add(this.fraForm16ARequest);
+            this.tabMain.Controls.Add(this.tblJustrpt);
+            this.tabMain.Controls.Add(this.tabDownload);
+            this.tabMain.Controls.Add(this.tblReturnStatus);
+            this.tabMain.Controls.Add(this.tabPage1);
+            this.tabMain.Font = new System.Drawing.Font("Arial", 8F);
+            this.tabMain.Location = new System.Drawing.Point(10, 79);
+            this.tabMain.Name = "tabMain";
+            this.tabMain.SelectedIndex = 0;
+            this.tabMain.Size = new System.Drawing.Size(792, 380);
+            this.tabMain.TabIndex = 18;
             // 
             // TDSLogin
             // 
@@ -2875,7 +2875,7 @@ namespace LinkAadharStatus
             this.ClientSize = new System.Drawing.Size(810, 494);
             this.Controls.Add(this.webBrowser3);
             this.Controls.Add(this.pictureBox1);
-            this.Controls.Add(this.cmdBack16);
+            this.Controls.Add(this.tabMain);
             this.Controls.Add(this.lblPlsWait);
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle;
             this.Icon = ((System.Drawing.Icon)(resources.GetObject("$this.Icon")));
@@ -2885,7 +2885,7 @@ namespace LinkAadharStatus
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
             this.Text = "TRACES";
             this.Load += new System.EventHandler(this.frmTRACES_Load);
-            this.cmdBack16.ResumeLayout(false);
+            this.tabMain.ResumeLayout(false);
             this.TDSLogin.ResumeLayout(false);
             this.TDSLogin.PerformLayout();
             this.grpInfo.ResumeLayout(false);
@@ -2935,7 +2935,7 @@ namespace LinkAadharStatus
         #endregion
 
         private System.Windows.Forms.Button btnLogin;
-        private System.Windows.Forms.TabControl cmdBack16;
+        private System.Windows.Forms.TabControl tabMain;
         private System.Windows.Forms.TabPage TDSLogin;
         private System.Windows.Forms.TabPage RequestConsolidatedTDSTCSStatement;
         internal System.Windows.Forms.Panel fraReqCon;

@@ -394,12 +394,12 @@ namespace LinkAadharStatus
             // Only the tab with exactly this text survives, shown first so that it stays shown. The
             // rename below must come after this loop, which runs over a copy of the pages since it
             // removes them.
-            cmdBack16.SelectedTab = tblValidate197;
-            foreach (TabPage tp in cmdBack16.TabPages.Cast<TabPage>().ToList())
+            tabMain.SelectedTab = tblValidate197;
+            foreach (TabPage tp in tabMain.TabPages.Cast<TabPage>().ToList())
             {
                 if (tp.Text != "Validate 197 Certificate")
                 {
-                    cmdBack16.TabPages.Remove(tp);
+                    tabMain.TabPages.Remove(tp);
                 }
             }
 

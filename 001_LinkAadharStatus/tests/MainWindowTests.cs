@@ -17,7 +17,7 @@ namespace LinkAadharStatus.Tests
         {
             using (var window = new MainWindow())
             {
-                var tabs = window.Control<TabControl>("cmdBack16");
+                var tabs = window.Control<TabControl>("tabMain");
                 Assert.Equal(new[] { "PAN and Aadhar link verification" }, tabs.TabPages.Cast<TabPage>().Select(tab => tab.Text));
                 Assert.True(tabs.SelectedTab.Visible);
                 Assert.True(window.Control<LinkLabel>("lblDownloadTemplate").Visible);
