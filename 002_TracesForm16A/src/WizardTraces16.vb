@@ -9,7 +9,7 @@ Public Class WizardTraces16
     Public dr As DataRow
     Public strFilePath As String
     Public strLine As String
-    Private Shared path() As String
+    Private Shared arrExtractedFiles() As String
     Private TotalFiles As Integer
     Private arrDetails() As String
     Private strTargetRootPath As String
@@ -63,11 +63,10 @@ Public Class WizardTraces16
                 End If
             End If
 
-            Dim Product As String = ""
-
             Me.TotalFiles = 1
 
-            ' The scratch folder is removed first so leftover files cannot come first in path.
+            ' The scratch folder is removed first so leftover files cannot come first in
+            ' arrExtractedFiles.
             If System.IO.Directory.Exists(txtCustomBrowse.Text & "\" & "ExtractFile_" & txtPassword.Text) Then
                 System.IO.Directory.Delete(txtCustomBrowse.Text & "\" & "ExtractFile_" & txtPassword.Text, True)
             End If
@@ -85,8 +84,9 @@ Public Class WizardTraces16
 
                 Next
 
-                ' Only top-level files are listed. An archive with none makes path(0) throw.
-                path = Directory.GetFiles(txtCustomBrowse.Text & "\" & "ExtractFile_" & txtPassword.Text)
+                ' Only top-level files are listed. An archive with none makes
+                ' arrExtractedFiles(0) throw.
+                arrExtractedFiles = Directory.GetFiles(txtCustomBrowse.Text & "\" & "ExtractFile_" & txtPassword.Text)
 
                 'Check financial year and TAN  is Matching or not
 
@@ -142,8 +142,6 @@ Public Class WizardTraces16
             If thePDFFiles.Length > 0 Then
                 ' In silent mode the certificates are regenerated without asking.
                 If blnHideMessage OrElse MessageBox.Show("Directory already contains certificates.Do you want to delete and regenerate certificates?", "TRACES Form 16 / 16A", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-                    Dim dirs As IEnumerable = System.IO.Directory.EnumerateDirectories(txtCustomBrowse.Text, "*.*", SearchOption.TopDirectoryOnly)
-
                     Dim objPath As System.IO.DirectoryInfo = New IO.DirectoryInfo(txtCustomBrowse.Text)
                     Dim subDirs() As System.IO.DirectoryInfo = objPath.GetDirectories
                     Dim i As Integer = 0
@@ -209,7 +207,7 @@ Public Class WizardTraces16
             End If
 
 
-            strFilePath = Me.path(0)
+            strFilePath = Me.arrExtractedFiles(0)
 
             Dim objFile As New FileStream(strFilePath, FileMode.Open, IO.FileAccess.Read)
             Dim objReader As New StreamReader(objFile)
@@ -221,15 +219,15 @@ Public Class WizardTraces16
             Me.dtCD.Columns.Add("PAN")
 
             Dim keyValue As String = ""
-            Dim Name As String = ""
+            Dim recordType As String = ""
             While Not objReader.EndOfStream
                 strLine = objReader.ReadLine()
                 arrString = strLine.Split("^")
 
                 If arrString.Length > 0 Then
-                    Name = arrString(0)
+                    recordType = arrString(0)
                 End If
-                If Name = "SP" Then
+                If recordType = "SP" Then
                     ' Only rows starting with "SP" are listed. A PAN equal to the previous SP
                     ' row's PAN is skipped, so only adjacent duplicates are removed.
                     If keyValue <> arrString(1) Then
@@ -328,14 +326,14 @@ Public Class WizardTraces16
         If value Is Nothing Then value = ""
         Dim sb As New System.Text.StringBuilder()
         Dim backslashes As Integer = 0
-        sb.Append(ChrW(34))
+        sb.Append(ControlChars.Quote)
         For Each ch As Char In value
             If ch = "\"c Then
                 backslashes += 1
             Else
                 ' Backslashes right before a quote are doubled and one more is added. For example,
                 ' a\"b becomes "a\\\"b".
-                If ch = ChrW(34) Then sb.Append("\"c, backslashes + 1)
+                If ch = ControlChars.Quote Then sb.Append("\"c, backslashes + 1)
                 backslashes = 0
             End If
             sb.Append(ch)
@@ -343,7 +341,7 @@ Public Class WizardTraces16
         ' Trailing backslashes are doubled so the closing quote is not escaped. For example,
         ' C:\dir\ becomes "C:\dir\\".
         sb.Append("\"c, backslashes)
-        sb.Append(ChrW(34))
+        sb.Append(ControlChars.Quote)
         Return sb.ToString()
     End Function
 
@@ -356,9 +354,7 @@ Public Class WizardTraces16
         MyExtract()
     End Sub
     Function RQ(ByVal StrVal As String) As String
-        Dim st As String = Replace(StrVal, "'", "''") ' Replace Single Quote with 2 Single quote for inserting Single Quote in SQL
-        Dim ret_val As String = st
-        Return ret_val ' Returns the string
+        Return Replace(StrVal, "'", "''") ' Replace Single Quote with 2 Single quote for inserting Single Quote in SQL
     End Function
     ''' <summary>
     ''' Values are written only for a table named "ChallanDetails": value(1) goes to PAN and
@@ -383,8 +379,7 @@ Public Class WizardTraces16
 
     Private Sub DataGridView1_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellContentClick
         Try
-            Dim iRow As Integer = e.RowIndex
-            Dim strPan As String = DataGridView1.Item(1, iRow).Value
+            Dim strPan As String = DataGridView1.Item(1, e.RowIndex).Value
             ' The file name is PAN_quarter_finyear.pdf. For example, PAN field "X" in Q2 with year
             ' field 2024 gives "X_Q2_2024-25.pdf". A header click has a RowIndex of -1, so it
             ' throws and a message is shown.
@@ -395,7 +390,7 @@ Public Class WizardTraces16
     End Sub
     Sub getData()
         Try
-            Dim objFile As New StreamReader(Me.path(0))
+            Dim objFile As New StreamReader(Me.arrExtractedFiles(0))
             Dim strLine As String
             strLine = objFile.ReadLine()
             Dim arrDtl() As String
@@ -536,7 +531,7 @@ Public Class WizardTraces16
             ' Only the first file listed at the top level of the scratch folder is read as the
             ' header file. Field 15 is the year and field 14 is the TAN. A non-numeric year makes
             ' Convert.ToInt32 throw, and the exception goes to the caller.
-            Dim rowLines() As String = (System.IO.File.ReadAllText(path(0))).Split(Environment.NewLine)
+            Dim rowLines() As String = (System.IO.File.ReadAllText(arrExtractedFiles(0))).Split(Environment.NewLine)
 
             Dim strHeader = rowLines(0)
             strHeaderArr = strHeader.Split("^")
@@ -546,7 +541,7 @@ Public Class WizardTraces16
             inputFileTAN = strHeaderArr(14)
             ' The expected FY is built as "(year-1)-year". For example, a field 15 of "2024" must
             ' match a cmdArgFY of "2023-2024".
-            Return IIf(cmdArgFY = (Convert.ToInt32(strHeaderArr(15)) - 1).ToString & "-" & strHeaderArr(15) And cmdArgTAN = strHeaderArr(14), True, False)
+            Return cmdArgFY = (Convert.ToInt32(strHeaderArr(15)) - 1).ToString & "-" & strHeaderArr(15) And cmdArgTAN = strHeaderArr(14)
         Catch ex As Exception
             Throw ex
         End Try
