@@ -1,8 +1,8 @@
 Imports System.Reflection
 Imports Traces_Form16A
 
-' B1: the command line run (a separate process, since the program ends with End). B2: the window
-' without arguments. Run with `xvfb-run -a dotnet test` under Mono.
+' The command line run (a separate process, since the program ends with End) and the window without
+' arguments. Run with `xvfb-run -a dotnet test` under Mono.
 Public Class WizardTraces16Tests
     Implements IDisposable
     Private ReadOnly work As String = Path.Combine(Path.GetTempPath(), "tf16a_" & Guid.NewGuid().ToString("N"))
@@ -44,7 +44,7 @@ Public Class WizardTraces16Tests
     End Sub
 
     <Fact>
-    Public Sub B1_CommandLine_WritesOnePdfPerPanAndSuccess()
+    Public Sub CommandLine_WritesOnePdfPerPanAndSuccess()
         Dim folder = RunSilent("2023-2024", "secret")
         Assert.True(File.Exists(Path.Combine(folder, "MUMA12345B_Q1.txt")))
         Assert.True(File.Exists(Path.Combine(folder, "txtSuccess.txt")))
@@ -71,7 +71,7 @@ Public Class WizardTraces16Tests
     <InlineData("2023-2024", "wrong", 33, "The password did not match.")>
     <InlineData("2023-2024", "secret", 34, "Selected file is invalid")>
     <InlineData("2023-2024", "secret", 33, "PDF converter failed with exit code 1", True)>
-    Public Sub B1_Errors_WriteFail(fy As String, password As String, fields As Integer, failure As String, Optional withoutConverter As Boolean = False)
+    Public Sub CommandLineErrors_WriteFail(fy As String, password As String, fields As Integer, failure As String, Optional withoutConverter As Boolean = False)
         Dim exeDir As String = Nothing
         If withoutConverter Then ' the program's folder without the converter jar
             exeDir = Directory.CreateDirectory(Path.Combine(work, "bin")).FullName
@@ -85,7 +85,7 @@ Public Class WizardTraces16Tests
     End Sub
 
     <Fact>
-    Public Sub B2_NoArguments_MessageThenWindow()
+    Public Sub NoArguments_MessageThenWindow()
         Dim messages As New List(Of String)
         Using form As New WizardTraces16(), timer As New System.Windows.Forms.Timer With {.Interval = 200}
             AddHandler timer.Tick,
